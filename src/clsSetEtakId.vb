@@ -89,6 +89,15 @@ Imports ESRI.ArcGIS.CatalogUI
         End Try
     End Sub
 
+    Public Overrides Sub OnCreate(ByVal hook As Object)
+        m_pApp = hook
+        MxDoc = m_pApp.Document
+        m_docEvents = m_pApp.Document
+        AddHandler m_docEvents.NewDocument, AddressOf DocumentEvents_NewDocument
+        AddHandler m_docEvents.OpenDocument, AddressOf DocumentEvents_OpenDocument
+        AddHandler m_docEvents.CloseDocument, AddressOf DocumentEvents_CloseDocument
+    End Sub
+
     Public Overrides Sub OnClick()
         Try
             LoadConf()
