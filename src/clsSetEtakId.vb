@@ -430,7 +430,7 @@ Imports ESRI.ArcGIS.CatalogUI
                 ' keep their new IDs.
                 If ETAKIDField = -1 Then
                     Cursor.Current = Cursors.Default
-                    MsgBox("Kihil " + Layer.Name + "puudub väli " + ETAKIDFieldName, MsgBoxStyle.Critical)
+                    MsgBox("Kihil " + Layer.Name + " puudub väli " + ETAKIDFieldName, MsgBoxStyle.Critical)
                     Exit Sub
                 End If
 
