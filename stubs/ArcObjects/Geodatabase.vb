@@ -7,8 +7,6 @@ Imports Npgsql
 Namespace ESRI.ArcGIS.Geodatabase
 
     Public Enum esriWorkspaceType
-        esriFileSystemWorkspace = 0
-        esriLocalDatabaseWorkspace = 1
         esriRemoteDatabaseWorkspace = 2
     End Enum
 
