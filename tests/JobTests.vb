@@ -36,11 +36,17 @@ Public Class JobTests
     End Function
 
     <Fact>
-    Public Sub OpeningTheDocumentBuildsTheEmptyIdFilter()
-        Dim messages As New List(Of String)
-        Dim dialog As SetIDForm = Click(ArcMap.OpenMap(Connection, "job_a"), messages)
+    Public Sub ANewDocumentBuildsTheEmptyIdFilter()
+        ' The other tests open the document; this one makes it new instead.
+        Dim mx As MxApplication = ArcMap.OpenMap(Connection, "job_a")
+        Dim messages As List(Of String) = Host.Messages(Sub()
+                                                            Dim command As New clsSetEtakId
+                                                            command.OnCreate(mx)
+                                                            mx.Document.New()
+                                                            command.OnClick()
+                                                        End Sub)
         Assert.Empty(messages)
-        Assert.Equal({"job_a 4 3"}, Rows(dialog.LayerList))
+        Assert.Equal({"job_a 4 3"}, Rows(Application.OpenForms.OfType(Of SetIDForm).Single().LayerList))
     End Sub
 
     <Fact>
