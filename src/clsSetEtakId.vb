@@ -335,25 +335,29 @@ Imports ESRI.ArcGIS.CatalogUI
                             End Try
 
                             ' This runs over a separate Npgsql connection built from the INI
-                            ' settings, not over the ArcGIS workspace connection. tmpstr(0) is
-                            ' taken as the schema and tmpstr(1) as the sequence name, so SeqName
-                            ' is expected in schema.name form.
+                            ' settings, not over the ArcGIS workspace connection, and closes it
+                            ' again. tmpstr(0) is taken as the schema and seqn as the sequence
+                            ' name; a name without a schema is looked up in public.
                             Dim sqlstr As String = "select count(1) from pg_catalog.pg_statio_all_sequences " & _
                             "where relname = @relname and schemaname = @schemaname"
 
                             Dim trycom As New Npgsql.NpgsqlCommand(sqlstr, trycon)
-                            trycom.Parameters.AddWithValue("@relname", tmpstr(1))
-                            trycom.Parameters.AddWithValue("@schemaname", tmpstr(0))
-                            If trycom.ExecuteScalar() = 1 Then
-                                r = Nothing
-                                c = Nothing
-                                qd = Nothing
-                                docDataSet = Nothing
-                                fw = Nothing
-                                dsEnum = Nothing
-                                GetSequenceDataset = ds
-                                Exit Function
-                            End If
+                            trycom.Parameters.AddWithValue("@relname", seqn)
+                            trycom.Parameters.AddWithValue("@schemaname", If(UBound(tmpstr) = 0, "public", tmpstr(0)))
+                            Try
+                                If trycom.ExecuteScalar() = 1 Then
+                                    r = Nothing
+                                    c = Nothing
+                                    qd = Nothing
+                                    docDataSet = Nothing
+                                    fw = Nothing
+                                    dsEnum = Nothing
+                                    GetSequenceDataset = ds
+                                    Exit Function
+                                End If
+                            Finally
+                                trycon.Close()
+                            End Try
 
 
                         End If
@@ -382,6 +386,7 @@ Imports ESRI.ArcGIS.CatalogUI
     End Function
 
     Public Sub AssignIDs(ByRef vorm As SetIDForm)
+        Dim tycon As Npgsql.NpgsqlConnection = Nothing
         Try
             Cursor.Current = Cursors.WaitCursor
             Dim qd As IQueryDef = Nothing
@@ -389,7 +394,6 @@ Imports ESRI.ArcGIS.CatalogUI
             ' GetSequenceDataset, which need not be the workspace of the layers being edited.
             Dim fw As IFeatureWorkspace = DirectCast(IDSeqDS.Workspace, IFeatureWorkspace)
             Dim dbci As IDatabaseConnectionInfo2 = DirectCast(fw, IDatabaseConnectionInfo2)
-            Dim tycon As Npgsql.NpgsqlConnection = Nothing
             Dim trycom As Npgsql.NpgsqlCommand = Nothing
             Dim FeatureID As Long
 
@@ -427,8 +431,11 @@ Imports ESRI.ArcGIS.CatalogUI
                 Dim ETAKIDField As Integer = FC.FindField(ETAKIDFieldName)
                 ' AcceptLayer also matches the alias, but FindField matches only the field name,
                 ' so a layer accepted through its alias stops the run here. Layers handled earlier
-                ' keep their new IDs.
+                ' keep their new IDs, and this layer's edit session ends unsaved.
                 If ETAKIDField = -1 Then
+                    If vorm.EditSession.Checked Then
+                        wsEdit.StopEditing(False)
+                    End If
                     Cursor.Current = Cursors.Default
                     MsgBox("Kihil " + Layer.Name + " puudub väli " + ETAKIDFieldName, MsgBoxStyle.Critical)
                     Exit Sub
@@ -463,6 +470,7 @@ Imports ESRI.ArcGIS.CatalogUI
                         Dim c As ICursor = qd.Evaluate
                         Dim r As IRow = c.NextRow
                         FeatureID = r.Value(0)
+                        Runtime.InteropServices.Marshal.ReleaseComObject(c)
                     ElseIf dbci.ConnectionDBMS = esriConnectionDBMS.esriDBMS_PostgreSQL Then
                         FeatureID = CLng(trycom.ExecuteScalar())
                     End If
@@ -505,6 +513,10 @@ Imports ESRI.ArcGIS.CatalogUI
             vorm.Close()
         Catch ex As Exception
             HandleError(ex)
+        Finally
+            If Not tycon Is Nothing Then
+                tycon.Close()
+            End If
         End Try
     End Sub
 

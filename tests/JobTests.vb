@@ -55,6 +55,10 @@ Public Class JobTests
         Dim dialog As SetIDForm = Click(ArcMap.OpenMap(Connection, "job_b", "job_text", "job_a"), messages)
         Assert.Empty(messages)
         Assert.Equal({"job_a 4 3", "job_b 2 1"}, Rows(dialog.LayerList))
+        ' A click closes the connection that looked for the sequence, so the next click reuses it.
+        dialog.Close()
+        Click(ArcMap.OpenMap(Connection, "job_a"), messages)
+        Assert.Equal(1L, CLng(Sql("SELECT count(*) FROM pg_stat_activity WHERE query LIKE '%pg_statio_all_sequences%' AND pid <> pg_backend_pid()")(0)))
     End Sub
 
     <Theory, InlineData(True), InlineData(False)>
