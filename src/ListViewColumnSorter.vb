@@ -13,7 +13,7 @@ Imports System.Runtime.InteropServices
 Imports System.Collections.Generic
 Imports Npgsql
 
-#Region "SetETAK_ID Class"
+#Region "Layer list sorting"
 ''' <summary>
 ''' Orders values by their integer parse, so counts sort by size rather than as text.
 ''' </summary>
