@@ -85,9 +85,7 @@ Public Class ListViewColumnSorter
 
         Else
 
-            Dim XEmptyString As String = listviewX.SubItems.Item(ColumnToSort).Text
-            Dim YEmptystring As String = listviewY.SubItems.Item(ColumnToSort).Text
-            compareResult = ObjectIntCompare.Compare(XEmptyString, YEmptystring)
+            compareResult = ObjectIntCompare.Compare(listviewX.SubItems.Item(ColumnToSort).Text, listviewY.SubItems.Item(ColumnToSort).Text)
 
 
         End If

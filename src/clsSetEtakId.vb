@@ -593,8 +593,7 @@ Imports ESRI.ArcGIS.CatalogUI
     Private Function GetFeatureCount(ByVal fc As IFeatureClass, ByVal All As Boolean) As Long
         Try
             If All Then
-                Dim total As Long = fc.FeatureCount(Nothing)
-                GetFeatureCount = total
+                GetFeatureCount = fc.FeatureCount(Nothing)
             Else
                 Dim totalempty As Long
                 ' -1 is returned when no empty values are configured, and also on error; the list
@@ -611,8 +610,6 @@ Imports ESRI.ArcGIS.CatalogUI
             End If
             Exit Function
         Catch ex As Exception
-            Dim xstacktrace As StackTrace = New StackTrace(ex, True)
-            Dim xStackFrame As StackFrame = xstacktrace.GetFrame(xstacktrace.FrameCount - 1)
             HandleError(ex)
             Return -1
         End Try
