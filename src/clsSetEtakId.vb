@@ -386,7 +386,7 @@ Imports ESRI.ArcGIS.CatalogUI
     End Function
 
     Public Sub AssignIDs(ByRef vorm As SetIDForm)
-        Dim tycon As Npgsql.NpgsqlConnection = Nothing
+        Dim trycon As Npgsql.NpgsqlConnection = Nothing
         Try
             Cursor.Current = Cursors.WaitCursor
             Dim qd As IQueryDef = Nothing
@@ -403,12 +403,12 @@ Imports ESRI.ArcGIS.CatalogUI
                 qd.Tables = "sys.dual"
             ElseIf dbci.ConnectionDBMS = esriConnectionDBMS.esriDBMS_PostgreSQL Then
                 Dim conn As String = "Server=" + pg_server + ";Database=" + pg_database + ";Port=" + pg_port + ";User Id=" + pg_user_id + ";Password=" + pg_password + ";"
-                tycon = New Npgsql.NpgsqlConnection(conn)
+                trycon = New Npgsql.NpgsqlConnection(conn)
                 ' The full SeqName is passed, schema included. The regclass cast resolves it as
                 ' PostgreSQL resolves any relation name.
-                trycom = New Npgsql.NpgsqlCommand("select nextval(CAST(@seqname AS regclass))", tycon)
+                trycom = New Npgsql.NpgsqlCommand("select nextval(CAST(@seqname AS regclass))", trycon)
                 trycom.Parameters.AddWithValue("@seqname", SeqName)
-                tycon.Open()
+                trycon.Open()
             End If
 
             For Each KLayer As KeyValuePair(Of String, ILayer) In AcceptedLayers
@@ -506,7 +506,7 @@ Imports ESRI.ArcGIS.CatalogUI
             Next
 
             If dbci.ConnectionDBMS = esriConnectionDBMS.esriDBMS_PostgreSQL Then
-                tycon.Close()
+                trycon.Close()
             End If
             Cursor.Current = Cursors.Default
             MsgBox("ETAK ID korrektsed väärtused omistatud", MsgBoxStyle.Information)
@@ -514,8 +514,8 @@ Imports ESRI.ArcGIS.CatalogUI
         Catch ex As Exception
             HandleError(ex)
         Finally
-            If Not tycon Is Nothing Then
-                tycon.Close()
+            If Not trycon Is Nothing Then
+                trycon.Close()
             End If
         End Try
     End Sub
