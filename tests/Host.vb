@@ -1,5 +1,5 @@
 ' Test helpers: the database that set_etakid.ini names, the dialog's rows, and the message boxes
-' that a job opens.
+' that the command opens.
 Imports System.Reflection
 Imports Npgsql
 
